@@ -1065,7 +1065,7 @@ Namespace MSProject
                 Case PjField.pjTaskName
                     Return mName
                 Case PjField.pjTaskID
-                    Return CStr(ID)
+                    Return CStr(Me.ID)
                 Case PjField.pjTaskMilestone
                     Return If(mMilestone, "Yes", "No")
                 Case PjField.pjTaskSummary

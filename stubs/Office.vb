@@ -23,18 +23,13 @@ Namespace Office
             mBars.Add(New CommandBar("Tools"))
         End Sub
 
-        ''' <summary>A bar by name or by position (from 1); an error when there is none.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As CommandBar
+        ''' <summary>A bar by name; an error when there is none.</summary>
+        Default Public ReadOnly Property Item(ByVal Index As String) As CommandBar
             Get
-                If TypeOf Index Is String Then
-                    For Each bar As CommandBar In mBars
-                        If String.Equals(bar.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return bar
-                    Next
-                ElseIf Index IsNot Nothing AndAlso IsNumeric(Index) Then
-                    Dim i As Integer = CInt(Index)
-                    If i >= 1 AndAlso i <= mBars.Count Then Return mBars(i - 1)
-                End If
-                Err.Raise(5, "CommandBars", "There is no command bar " & CStr(Index) & ".")
+                For Each bar As CommandBar In mBars
+                    If String.Equals(bar.Name, Index, StringComparison.OrdinalIgnoreCase) Then Return bar
+                Next
+                Err.Raise(5, "CommandBars", "There is no command bar " & Index & ".")
                 Return Nothing
             End Get
         End Property
@@ -122,7 +117,7 @@ Namespace Office
         End Function
 
         ''' <summary>A control by position (from 1) or by caption; an error when there is none.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As CommandBarControl
+        Default Public ReadOnly Property Item(ByVal Index As String) As CommandBarControl
             Get
                 If TypeOf Index Is String Then
                     For Each ctrl As CommandBarControl In Items
