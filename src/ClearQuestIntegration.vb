@@ -1,5 +1,3 @@
-Imports CCINTSVRLib = CCINTSVRLib
-Imports ClearQuestOleServer = ClearQuestOleServer
 Imports System.Windows.Forms
 
 Public Class ClearQuestExporter

@@ -157,7 +157,7 @@ Public Class ClearQuestSynchronizer
             ' changed. Every other outcome reverts, so no record is left open for edit.
             If direction <> 2 And taskproxy.EditEntity() Then
                 If taskproxy.Synchronize(frm, direction) Then
-                    If taskproxy.CQChanged() Then
+                    If taskproxy.CQChanged Then
                         taskproxy.CommitEntity(frm, False)
                     Else
                         taskproxy.RevertEntity()
