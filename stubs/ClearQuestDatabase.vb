@@ -1,7 +1,7 @@
 ' Stand-in for the ClearQuest server: the database itself, kept in one XML file that the
-' environment variable CQ_DATABASE names. A session reads it when it logs in; committing or
-' deleting a record writes that record into the file. Used by the ClearQuestOleServer and
-' CCINTSVRLib stand-ins; not part of either real library.
+' environment variable CQ_DATABASE names. A session reads it when it logs in (and one record
+' again on Reload); committing or deleting a record writes that record into the file. Used by
+' the ClearQuestOleServer and CCINTSVRLib stand-ins; not part of either real library.
 '
 ' File format (root <database name="SAMPL">, children in any order):
 '   <package name="AMWorkActivitySchedule" revision="1.0"> <member recordType="Activity"/> ... </package>
@@ -158,6 +158,22 @@ Namespace ClearQuestOleServer
             doc.Save(Path)
         End Sub
 
+        ' Reads the record again from the file as it is now; False when it is no longer there.
+        Friend Function ReloadRecord(ByVal r As StoredRecord) As Boolean
+            Dim e As XElement = XDocument.Load(Path).Descendants("record").FirstOrDefault(Function(x) CInt(x.Attribute("dbid")) = r.DbId)
+            If e Is Nothing Then
+                Records.Remove(r)
+                Return False
+            End If
+            r.Id = Attr(e, "id")
+            r.Values.Clear()
+            For Each v As XElement In e.Elements("value")
+                r.Values(Attr(v, "field")) = v.Value
+            Next
+            If Not Records.Contains(r) Then Records.Add(r)
+            Return True
+        End Function
+
         ' A db id not used in this session nor in the file as it is now.
         Friend Function NewDbId() As Integer
             Dim inFile As Integer = XDocument.Load(Path).Descendants("record").Select(Function(e) CInt(e.Attribute("dbid"))).DefaultIfEmpty(0).Max()
@@ -178,8 +194,12 @@ Namespace ClearQuestOleServer
             Return Records.FirstOrDefault(Function(r) r.RecordType = recordType And r.DbId = dbid)
         End Function
 
-        Private Shared Function Members(ByVal e As XElement) As List(Of String)
-            Return e.Elements("member").Select(Function(m) Attr(m, "recordType")).ToList()
+        Private Function Members(ByVal e As XElement) As List(Of String)
+            Dim names As List(Of String) = e.Elements("member").Select(Function(m) Attr(m, "recordType")).ToList()
+            For Each n As String In names
+                If FindEntityDef(n) Is Nothing Then Throw Bad(Attr(e, "name") & " has unknown record type " & n)
+            Next
+            Return names
         End Function
 
         Private Shared Function Attr(ByVal e As XElement, ByVal name As String) As String

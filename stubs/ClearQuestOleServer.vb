@@ -268,10 +268,10 @@ Namespace ClearQuestOleServer
             mEdits = Nothing
         End Sub
 
-        ' Values are read from the stored record, so this only checks that it is still there.
+        ' Reads the record again from the database file, which other sessions may have written.
         Public Sub Reload()
             If mEdits IsNot Nothing Then Throw New InvalidOperationException("Record " & GetDisplayName() & " is open for editing.")
-            If mRecord Is Nothing OrElse Not mSession.Database.Records.Contains(mRecord) Then
+            If mRecord Is Nothing OrElse Not mSession.Database.ReloadRecord(mRecord) Then
                 Throw New InvalidOperationException("Record " & GetDisplayName() & " is not in the database.")
             End If
         End Sub
