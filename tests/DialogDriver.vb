@@ -93,6 +93,8 @@ Friend Class DialogDriver
     Public Shared Function Progress(Optional ByVal check As Action(Of Form) = Nothing, Optional ByVal before As Action(Of Form) = Nothing) As Func(Of Form, Boolean)
         Dim started As Boolean = False
         Return Function(f)
+                   ' Under Mono a dialog closed by Hide leaves the form that opened it disabled.
+                   f.Enabled = True
                    Dim start = CType(Find(f, "btnStartStop"), Button)
                    If Not started Then
                        started = True
