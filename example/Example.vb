@@ -35,6 +35,16 @@ Module Program
             End Try
         End If
 
+        ' Under Mono a dialog that closes itself with Hide leaves the window below it disabled; the
+        ' host enables the topmost window again, as Windows does.
+        Dim enabler As New System.Windows.Forms.Timer With {.Interval = 250}
+        AddHandler enabler.Tick, Sub()
+                                     Dim forms(System.Windows.Forms.Application.OpenForms.Count - 1) As System.Windows.Forms.Form
+                                     CType(System.Windows.Forms.Application.OpenForms, ICollection).CopyTo(forms, 0)
+                                     If forms.Length > 0 AndAlso Not forms(forms.Length - 1).Enabled Then forms(forms.Length - 1).Enabled = True
+                                 End Sub
+        enabler.Start()
+
         Dim addIn As New CQMSPInt.Connect()
         Dim custom As Array = New Object() {}
         addIn.OnConnection(app, AddInDesignerObjects.ext_ConnectMode.ext_cm_Startup, New AddInInstance(), custom)
