@@ -569,8 +569,8 @@ nextentry:
                     done = True
                 Else
                     SetCustomProperty(PROJ_TASK_FIELD_MAPPING & propindex, splitstring)
+                    propindex = propindex + 1
                 End If
-                propindex = propindex + 1
             Loop
         End If
 

@@ -1,0 +1,152 @@
+' Admin > Link and Admin > Update, and the link data they keep in the plan's document properties.
+Public Class LinkTests
+
+    ' Text1 has a name, Text2 a formula, Text3 a value list and Text4 data on a task: none is free.
+    Private Const UsedFields As String = "<plan revision=""1""><tasks><task name=""A""/><task name=""B"" pjTaskText4=""x""/></tasks><customFields>" &
+        "<customField field=""pjTaskText1"" name=""Notes"" formula=""""/><customField field=""pjTaskText2"" name="""" formula=""[Name]""/>" &
+        "<customField field=""pjTaskText3"" name="""" formula=""""><value>v</value></customField></customFields></plan>"
+
+    <Fact>
+    Public Sub LinkSetsUpFiveFreeTextFieldsAndWritesTheLinkData()
+        Using host As New Host(UsedFields)
+            Dim seen = host.Click("ClearQuestLink",
+                Function(f)
+                    Dim available = CType(DialogDriver.Find(f, "lstAvailable"), ListBox)
+                    Dim ok = DialogDriver.Find(f, "btnOK")
+                    Assert.Equal("Text5", available.Items(0))
+                    For i = 1 To 4
+                        available.SelectedIndex = 0
+                    Next
+                    Assert.False(ok.Enabled)
+                    available.SelectedIndex = 0
+                    Assert.True(ok.Enabled)
+                    CType(ok, Button).PerformClick()
+                    Return True
+                End Function, DialogDriver.Answer(DialogResult.OK)).Seen
+            Assert.Contains("now linked to the ClearQuest database SAMPL", seen(1))
+            ' Linked and connected: a second link is refused.
+            seen = host.Click("ClearQuestLink", DialogDriver.Answer(DialogResult.OK)).Seen
+            Assert.Contains("""plan.xml"" is already linked to the ClearQuest database SAMPL", seen(0))
+            Dim plan = host.Close()
+            Dim p = Props(plan)
+            Assert.Equal({"2", "SAMPL", "Activity Task ", ",0"}, {p("FileFormatVersion"), p("DB"), p("CQRecordTypes"), p("ParentChildMapping")})
+            Assert.StartsWith("plan.xml ", p("CallerID"))
+            ' Text5 to Text9 in slot order.
+            Assert.Equal({"188743743", "188743746", "188743747", "188743748", "188743749"}, {p("TID"), p("Type"), p("Data"), p("Data2"), p("Data3")})
+            Assert.Equal(22, Mappings(p).Count)
+            Assert.Equal({"Activity", "Task"}, Mappings(p).Select(Function(m) m.Split("."c)(0)).Distinct().OrderBy(Function(t) t))
+            Dim fields = plan...<customField>.ToDictionary(Function(c) c.@field)
+            Assert.Equal({"CQ Record ID", "CQ Record Type", "CQ Data", "CQ Data2", "CQ Data3"}, {5, 6, 7, 8, 9}.Select(Function(n) fields("pjTaskText" & n).@name))
+            Assert.Equal({"Activity", "Task"}, fields("pjTaskText6").<value>.Select(Function(v) v.Value))
+        End Using
+        ' Cancel, or a database without the package, leaves the plan unlinked.
+        Using host As New Host(Host.Plan("A"))
+            host.Click("ClearQuestLink", DialogDriver.Click("btnCancel"))
+            Dim plan = host.Close()
+            Assert.Empty(plan...<property>)
+            Assert.Empty(plan...<customField>)
+        End Using
+        Dim db = Host.Sample()
+        db.Root.<package>.Remove()
+        Using host As New Host(Host.Plan("A"), db)
+            Dim seen = host.Click("ClearQuestLink", DialogDriver.Answer(DialogResult.OK)).Seen
+            Assert.Contains("no record types that can be linked", seen(0))
+            Assert.Empty(host.Close()...<property>)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateReloadsTheRecordTypesOfTheDatabaseItOpened()
+        Dim linked As XDocument
+        Using host As New Host(Host.Plan("A"))
+            host.Link()
+            linked = host.Close()
+        End Using
+        Dim db = Host.Sample()
+        Dim bug = New XElement(db.Root.<recordType>.First(Function(r) r.@name = "Activity"))
+        bug.@name = "Bug"
+        db.Root.Add(bug)
+        db.Root.<package>.First().Add(<member recordType="Bug"/>)
+        Using host As New Host(linked.ToString(), db)
+            Dim seen = host.Click("ClearQuestUpdate", DialogDriver.Answer(DialogResult.OK)).Seen
+            Assert.Equal({"MessageBoxForm: The list of ClearQuest record types has been updated."}, seen)
+            Dim plan = host.Close()
+            Dim p = Props(plan)
+            Assert.Equal("Activity Task Bug ", p("CQRecordTypes"))
+            Assert.Equal(11, Mappings(p).Where(Function(m) m.StartsWith("Bug.")).Count())
+            Assert.Equal(33, Mappings(p).Distinct().Count())
+            Assert.Equal({"Activity", "Task", "Bug"}, plan...<customField>.First(Function(c) c.@field = "pjTaskText2").<value>.Select(Function(v) v.Value))
+        End Using
+        ' Linked to another database: No leaves the plan unconnected and ends the job; Yes goes on with SAMPL.
+        linked...<property>.First(Function(e) e.@name.EndsWith(":DB")).@value = "OTHER"
+        For Each answer In {DialogResult.No, DialogResult.Yes}
+            Using host As New Host(linked.ToString(), db)
+                Dim steps = {DialogDriver.Answer(answer), DialogDriver.Answer(DialogResult.OK)}.Take(If(answer = DialogResult.Yes, 2, 1)).ToArray()
+                Dim seen = host.Click("ClearQuestUpdate", steps).Seen
+                Assert.Contains("linked to the ClearQuest database OTHER, but you are logged in to the database SAMPL", seen(0))
+                Dim p = Props(host.Close())
+                Assert.Equal(If(answer = DialogResult.Yes, "SAMPL|Activity Task Bug ", "OTHER|Activity Task "), p("DB") & "|" & p("CQRecordTypes"))
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LinkDataSurvivesTheRoundTripThroughThePlanFile()
+        Using host As New Host(Host.Plan("A"))
+            Dim p As New CQMSPInt.ProjectProxy(host.Project)
+            For Each t In {"Activity", "Task", "Bug"}
+                p.AddCQRecordType(t)
+            Next
+            ' 33 mappings: over 1200 characters, spread over five properties.
+            p.CreateDefaultTaskFieldMappings()
+            p.CQParentReferenceField = "Parent"
+            p.ParentChildMappingEnabled = True
+            p.WriteProperties()
+            Dim r = Reopen(host)
+            Assert.Equal({"Activity", "Task", "Bug"}, r.CQRecordTypes.Cast(Of String)())
+            Assert.Equal(Dump(p), Dump(r))
+            Assert.Equal("Parent/True", r.CQParentReferenceField & "/" & r.ParentChildMappingEnabled)
+            ' A shorter string leaves none of the longer one's parts behind.
+            For Each key In r.TaskFieldMappings.Keys.Cast(Of String)().Where(Function(k) k.StartsWith("Bug.")).ToList()
+                r.TaskFieldMappings.Remove(key)
+            Next
+            r.ParentChildMappingEnabled = False
+            r.WriteProperties()
+            Dim again = Reopen(host)
+            Assert.Equal(22, Dump(again).Count)
+            Assert.Equal(Dump(r), Dump(again))
+            Assert.Equal("Parent/False", again.CQParentReferenceField & "/" & again.ParentChildMappingEnabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddTaskFieldMappingRefusesAFieldAlreadyMappedForTheRecordType()
+        Dim p As New CQMSPInt.ProjectProxy()
+        Assert.True(p.AddTaskFieldMapping("Activity", "Headline", 188743694, 1, 1))
+        Assert.False(p.AddTaskFieldMapping("Activity", "Headline", 188743731, 1, 1))
+        Assert.False(p.AddTaskFieldMapping("Activity", "Owner", 188743694, 1, 1))
+        Assert.True(p.AddTaskFieldMapping("Task", "Headline", 188743694, 1, 1))
+        Assert.Equal(2, p.TaskFieldMappings.Count)
+    End Sub
+
+    ' The link data by its name after "ClearQuestIntegrationData:".
+    Private Shared Function Props(ByVal plan As XDocument) As Dictionary(Of String, String)
+        Return plan...<property>.ToDictionary(Function(e) e.@name.Split(":"c)(1), Function(e) e.@value)
+    End Function
+
+    ' The mapping entries, joined from all parts of the mapping property.
+    Private Shared Function Mappings(ByVal p As Dictionary(Of String, String)) As List(Of String)
+        Dim parts = p.Where(Function(kv) kv.Key.StartsWith("TaskFieldMapping")).OrderBy(Function(kv) CInt("0" & kv.Key.Substring(16)))
+        Return String.Concat(parts.Select(Function(kv) kv.Value)).Split(" "c).ToList()
+    End Function
+
+    Private Shared Function Reopen(ByVal host As Host) As CQMSPInt.ProjectProxy
+        host.Project.SaveAs()
+        host.App.FileOpen(host.PlanPath)
+        Return New CQMSPInt.ProjectProxy(host.Project)
+    End Function
+
+    Private Shared Function Dump(ByVal p As CQMSPInt.ProjectProxy) As List(Of String)
+        Return p.TaskFieldMappings.Values.Cast(Of CQMSPInt.FieldMapping)().Select(Function(m) m.CQRecordType & "." & m.CQField & "=" & m.MSPField & "," & m.Precedence & "," & m.DataType).OrderBy(Function(s) s).ToList()
+    End Function
+End Class
