@@ -225,6 +225,69 @@ Public Class ClearQuestImporter
 
     End Sub
 
+    Public Function OnStart(ByVal frm As frmProgress)
+        Dim i As Integer
+        Dim savedCursor As Cursor
+
+        Dim picked As ClearQuestOleServer.OAdEntity
+        Dim entity As ClearQuestOleServer.OAdEntity
+
+        Dim TP As TaskProxy
+        Dim session As ClearQuestOleServer.Session
+
+        session = mvarProjectProxy.Session
+        Dim changesMade As Boolean = False
+
+        mvarCancel = False
+        savedCursor = frm.Cursor
+        frm.Cursor = Cursors.WaitCursor
+
+        frm.progress.Minimum = 0
+        frm.progress.Maximum = mvarSelectedEntities.Count
+
+        ' Any error ends the whole run at Failed, so the records after it are not imported.
+        On Error GoTo Failed
+
+        ' The selection is 0-based, so the bar shows i + 1.
+        For i = 0 To mvarSelectedEntities.Count - 1
+            System.Windows.Forms.Application.DoEvents()
+            If mvarCancel Then Exit For
+
+            frm.progress.Value = i + 1
+
+            picked = mvarSelectedEntities.Item(i)
+            entity = session.GetEntity(picked.GetEntityDefName, picked.GetDisplayName)
+
+            If mvarLinkedTasks.ContainsKey(entity.GetDisplayName) Then
+                frm.LogMessage(I18N.ResStringFormatted("strImportRecordAlreadyLinked", _
+                    entity.GetDisplayName, mvarLinkedTasks.Item(entity.GetDisplayName).Name), False)
+            Else
+                TP = New TaskProxy
+                TP.Init(mvarProjectProxy, entity.GetEntityDefName)
+                Import(frm, entity, TP)
+                changesMade = True
+            End If
+        Next
+
+        ' Parents are applied after the loop, so a child finds its parent's task whichever was
+        ' imported first.
+        mvarProjectProxy.ApplyParentChildRelationships()
+
+        If changesMade Then mvarProjectProxy.Save("strSave", "strImportSave")
+
+GoHere:
+        frm.Cursor = savedCursor
+        Exit Function
+
+Failed:
+        ' Logged before On Error Resume Next, which clears Err.
+        frm.LogMessage(I18N.ResStringFormatted("errImportError", Err.Number, Err.Description), False)
+        On Error Resume Next
+        Err.Clear()
+        GoTo GoHere
+
+    End Function
+
     Public Function OnStop(ByVal frm As frmProgress)
         mvarCancel = True
     End Function
