@@ -1981,10 +1981,10 @@ reset:
         mvarProject.Application.CustomFieldProperties(CType(DataField3, MSProject.PjCustomField), CType(0, MSProject.PjCustomFieldAttribute), CType(10, MSProject.PjSummaryCalc))
 
         'read the record types from the value list of the EntityDef field
-        x = 1
+        x = 0
         On Error GoTo ApplyDefaultFieldMapping
         Do
-            ' Value-list items are read from index 1 until the index passes the end; the error
+            ' Value-list items are read from index 0 until the index passes the end; the error
             ' raised there leaves the loop. Each item becomes a record type, and duplicates are
             ' ignored.
             CQEntityDef = mvarProject.Application.CustomFieldValueListGetItem(CType(mvarTaskCQEntityDefField, MSProject.PjCustomField), CType(0, MSProject.PjValueListItem), x)
