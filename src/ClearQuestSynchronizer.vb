@@ -176,6 +176,8 @@ Public Class ClearQuestSynchronizer
             End If
 
 NextTask:
+            ' Clears an error that jumped here, so the handler also catches a later task's error.
+            On Error GoTo -1
         Next
 
         'Apply parallel, and mark holders if tasks removed

@@ -1102,7 +1102,7 @@ CleanUp:
             CheckTask = ProjectProxy.FindAssociatedTask(cqparent)
             If CheckTask Is Nothing Then
                 Return False
-            ElseIf Task.ID = CheckTask.OutlineParent.ID Then
+            ElseIf CheckTask.OutlineParent IsNot Nothing AndAlso Task.ID = CheckTask.OutlineParent.ID Then
                 Return True
             End If
         End If
