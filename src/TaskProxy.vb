@@ -890,6 +890,7 @@ errout:
                     Return False
                 End If
                 res.Name = frmseluser.CQUser
+                mspowner = res.Name
                 errstr = mvarEntity.SetFieldValue("Owner", res.Name)
                 If errstr <> "" Then
                     Return False
