@@ -150,8 +150,8 @@ GoHere:
         Exit Function
 
 Failed:
-        On Error Resume Next
         frm.LogMessage(I18N.ResStringFormatted("errExportError", Err.Number, Err.Description), False)
+        On Error Resume Next
         Err.Clear()
         GoTo GoHere
 
