@@ -27,6 +27,7 @@ Partial Public Class frmCreateMapping
         Call PopulateTextFields()
         'Save params
         mvarProjectProxy = proxy
+        mvarCQRecordType = CQRecordType
         mvarValidCQFields = mvarProjectProxy.FindMappableCQTaskFields(CQRecordType)
         mvarValidMSPFields = mvarProjectProxy.FindMappableMSPTaskFields(CQRecordType)
         Call PopulateCQFields()
