@@ -296,7 +296,7 @@ Success:
         End If
         ' On the string path mspv still holds the Project value from before the write. On the date
         ' path it holds the reformatted ClearQuest date.
-        args = New Object() {strFieldName, strFieldName, mspv, CQValue}
+        args = New Object() {CQFieldID, strFieldName, mspv, CQValue}
         frm.LogMessage(I18N.ResStringFormatted("strImportCQChanged", args), True)
 
         Exit Function
@@ -353,7 +353,7 @@ ShouldBeOK:
             ' Note that from now on CQValue should reflect the _current_ value
             mvarCQFieldValue = mspv
             mvarTaskProxy.Entity.SetFieldValue(CQFieldID, mspv)
-            args = New Object() {CQFieldID, prevCQValue, mspv, CQFieldID}
+            args = New Object() {strFieldName, prevCQValue, mspv, CQFieldID}
             frm.LogMessage(I18N.ResStringFormatted("strExportMSPChanged", args), True)
             ' Marks the owning TaskProxy as having a modified entity.
             mvarTaskProxy.CQChanged = True

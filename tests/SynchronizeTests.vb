@@ -68,7 +68,9 @@ Public Class SynchronizeTests
             Task(host, 0).SetField(MSProject.PjField.pjTaskResourceNames, "bob")
             Edit(host, "SAMPL00000006", "am_planned_work", "12h")
             Edit(host, "SAMPL00000006", "Owner", "bob")
-            Sync(host, "rbtnBoth")
+            Dim log = Sync(host, "rbtnBoth")
+            Assert.Contains("ClearQuest field am_planned_work copied to Project field Work", log)
+            Assert.Contains("Project field Name copied to ClearQuest", log)
             Assert.Equal({"Release 1.0 final", "bob"}, {Value(host, "SAMPL00000004", "Headline"), Value(host, "SAMPL00000004", "Owner")})
             Assert.Equal({"12h", "bob"}, {host.Field("Design review", "pjTaskWork"), host.Field("Design review", "pjTaskResourceNames")})
             ' Nothing is left to copy, and no record is committed.
