@@ -267,41 +267,12 @@ Namespace MSProject
     End Enum
 
     ''' <summary>
-    ''' The custom task fields the add-in offers for its link data (Text1 to Text30, see
-    ''' frmSelectTaskColumns). They hold at most 255 characters. The custom-field methods of
-    ''' Application take any PjField id.
+    ''' The custom task fields (Text1 to Text30, see frmSelectTaskColumns); the code passes them as
+    ''' numbers. They hold at most 255 characters. The custom-field methods of Application take any
+    ''' PjField id.
     ''' </summary>
     Public Enum PjCustomField
         pjTaskText1 = 188743731
-        pjTaskText2 = 188743734
-        pjTaskText3 = 188743737
-        pjTaskText4 = 188743740
-        pjTaskText5 = 188743743
-        pjTaskText6 = 188743746
-        pjTaskText7 = 188743747
-        pjTaskText8 = 188743748
-        pjTaskText9 = 188743749
-        pjTaskText10 = 188743750
-        pjTaskText11 = 188743997
-        pjTaskText12 = 188743998
-        pjTaskText13 = 188743999
-        pjTaskText14 = 188744000
-        pjTaskText15 = 188744001
-        pjTaskText16 = 188744002
-        pjTaskText17 = 188744003
-        pjTaskText18 = 188744004
-        pjTaskText19 = 188744005
-        pjTaskText20 = 188744006
-        pjTaskText21 = 188744007
-        pjTaskText22 = 188744008
-        pjTaskText23 = 188744009
-        pjTaskText24 = 188744010
-        pjTaskText25 = 188744011
-        pjTaskText26 = 188744012
-        pjTaskText27 = 188744013
-        pjTaskText28 = 188744014
-        pjTaskText29 = 188744015
-        pjTaskText30 = 188744016
     End Enum
 
     ''' <summary>
@@ -378,7 +349,7 @@ Namespace MSProject
         End Function
 
         Friend Function IsTextField(ByVal id As Integer) As Boolean
-            Return [Enum].IsDefined(GetType(PjCustomField), id)
+            Return [Enum].GetName(GetType(PjField), id) Like "pjTaskText#*"
         End Function
 
         ''' <summary>A date as the stand-in gives it back: yyyy-MM-dd HH:mm:ss. False when text is no date.</summary>

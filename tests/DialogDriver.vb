@@ -66,7 +66,7 @@ Friend Class DialogDriver
     End Sub
 
     ' The message of a message box, otherwise the form's caption.
-    Public Shared Function MessageOf(ByVal f As Form) As String
+    Private Shared Function MessageOf(ByVal f As Form) As String
         Dim field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         If field IsNot Nothing Then Return CStr(field.GetValue(f))
         Return f.Text

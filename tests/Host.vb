@@ -50,7 +50,7 @@ Friend Class Host
         Return Click("ClearQuestLink", AddressOf ChooseFiveColumns, DialogDriver.Answer(DialogResult.OK))
     End Function
 
-    Public Shared Function ChooseFiveColumns(ByVal f As Form) As Boolean
+    Private Shared Function ChooseFiveColumns(ByVal f As Form) As Boolean
         Dim available = CType(DialogDriver.Find(f, "lstAvailable"), ListBox)
         For i = 1 To 5
             available.SelectedIndex = 0
@@ -77,6 +77,13 @@ Friend Class Host
     ' The records of one type in the database file, by id.
     Public Function Records(ByVal type As String) As Dictionary(Of String, XElement)
         Return Database().Descendants("record").Where(Function(r) r.@type = type).ToDictionary(Function(r) r.@id)
+    End Function
+
+    ' The mapping entries in a plan file, joined from all parts of the mapping property.
+    Public Shared Function Mappings(ByVal plan As XDocument) As String()
+        Dim parts = plan...<property>.Where(Function(p) p.@name.Contains(":TaskFieldMapping")).
+            OrderBy(Function(p) CInt("0" & p.@name.Split(":"c)(1).Substring(16)))
+        Return String.Concat(parts.Select(Function(p) p.@value)).Split(" "c)
     End Function
 
     ' Shuts the add-in down and writes the plan back to its file, which it returns.

@@ -33,8 +33,8 @@ Public Class LinkTests
             Assert.StartsWith("plan.xml ", p("CallerID"))
             ' Text5 to Text9 in slot order.
             Assert.Equal({"188743743", "188743746", "188743747", "188743748", "188743749"}, {p("TID"), p("Type"), p("Data"), p("Data2"), p("Data3")})
-            Assert.Equal(22, Mappings(p).Count)
-            Assert.Equal({"Activity", "Task"}, Mappings(p).Select(Function(m) m.Split("."c)(0)).Distinct().OrderBy(Function(t) t))
+            Assert.Equal(22, Host.Mappings(plan).Length)
+            Assert.Equal({"Activity", "Task"}, Host.Mappings(plan).Select(Function(m) m.Split("."c)(0)).Distinct().OrderBy(Function(t) t))
             Dim fields = plan...<customField>.ToDictionary(Function(c) c.@field)
             Assert.Equal({"CQ Record ID", "CQ Record Type", "CQ Data", "CQ Data2", "CQ Data3"}, {5, 6, 7, 8, 9}.Select(Function(n) fields("pjTaskText" & n).@name))
             Assert.Equal({"Activity", "Task"}, fields("pjTaskText6").<value>.Select(Function(v) v.Value))
@@ -73,8 +73,8 @@ Public Class LinkTests
             Dim plan = host.Close()
             Dim p = Props(plan)
             Assert.Equal("Activity Task Bug ", p("CQRecordTypes"))
-            Assert.Equal(11, Mappings(p).Where(Function(m) m.StartsWith("Bug.")).Count())
-            Assert.Equal(33, Mappings(p).Distinct().Count())
+            Assert.Equal(11, Host.Mappings(plan).Where(Function(m) m.StartsWith("Bug.")).Count())
+            Assert.Equal(33, Host.Mappings(plan).Distinct().Count())
             Assert.Equal({"Activity", "Task", "Bug"}, plan...<customField>.First(Function(c) c.@field = "pjTaskText2").<value>.Select(Function(v) v.Value))
         End Using
         ' Linked to another database: No leaves the plan unconnected and ends the job; Yes goes on with SAMPL.
@@ -132,12 +132,6 @@ Public Class LinkTests
     ' The link data by its name after "ClearQuestIntegrationData:".
     Private Shared Function Props(ByVal plan As XDocument) As Dictionary(Of String, String)
         Return plan...<property>.ToDictionary(Function(e) e.@name.Split(":"c)(1), Function(e) e.@value)
-    End Function
-
-    ' The mapping entries, joined from all parts of the mapping property.
-    Private Shared Function Mappings(ByVal p As Dictionary(Of String, String)) As List(Of String)
-        Dim parts = p.Where(Function(kv) kv.Key.StartsWith("TaskFieldMapping")).OrderBy(Function(kv) CInt("0" & kv.Key.Substring(16)))
-        Return String.Concat(parts.Select(Function(kv) kv.Value)).Split(" "c).ToList()
     End Function
 
     Private Shared Function Reopen(ByVal host As Host) As CQMSPInt.ProjectProxy

@@ -59,9 +59,9 @@ Public Class MappingTests
             Assert.Contains("New mappings take effect", seen(3))
             host.Project.SaveAs()
             Dim plan = XDocument.Load(host.PlanPath)
-            Assert.Contains("Activity.Priority=188743747,2,1", Mappings(plan))
-            Assert.Contains("Activity.Headline=188743694,0,1", Mappings(plan))
-            Assert.Equal(23, Mappings(plan).Length)
+            Assert.Contains("Activity.Priority=188743747,2,1", Host.Mappings(plan))
+            Assert.Contains("Activity.Headline=188743694,0,1", Host.Mappings(plan))
+            Assert.Equal(23, Host.Mappings(plan).Length)
             Dim text7 = plan...<customField>.Single(Function(c) c.@field = "pjTaskText7")
             Assert.Equal("CQ Priority", text7.@name)
             Assert.Equal({"1-High", "2-Medium", "3-Low"}, text7.<value>.Select(Function(v) v.Value))
@@ -81,8 +81,8 @@ Public Class MappingTests
             Assert.Equal(11, edited.Length)
             Assert.DoesNotContain(edited, Function(r) r.StartsWith("Activity.Priority|"))
             plan = host.Close()
-            Assert.DoesNotContain(Mappings(plan), Function(m) m.StartsWith("Activity.Priority="))
-            Assert.Equal(22, Mappings(plan).Length)
+            Assert.DoesNotContain(Host.Mappings(plan), Function(m) m.StartsWith("Activity.Priority="))
+            Assert.Equal(22, Host.Mappings(plan).Length)
             Assert.Equal("", plan...<customField>.Single(Function(c) c.@field = "pjTaskText7").@name)
         End Using
     End Sub
@@ -155,13 +155,6 @@ Public Class MappingTests
     Private Shared Sub Click(ByVal f As Form, ByVal name As String)
         CType(DialogDriver.Find(f, name), Button).PerformClick()
     End Sub
-
-    ' The mapping entries in the plan file, joined from all parts of the mapping property.
-    Private Shared Function Mappings(ByVal plan As XDocument) As String()
-        Dim parts = plan...<property>.Where(Function(p) p.@name.Contains(":TaskFieldMapping")).
-            OrderBy(Function(p) CInt("0" & p.@name.Split(":"c)(1).Substring(16)))
-        Return String.Concat(parts.Select(Function(p) p.@value)).Split(" "c)
-    End Function
 
     ' Runs the actions on the dialog one at a time. Each is posted rather than run in the step,
     ' since Mono's timer does not tick again inside its own tick: a dialog an action opens is then
