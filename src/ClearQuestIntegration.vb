@@ -79,6 +79,8 @@ Public Class ClearQuestExporter
         ' The collection is 1-based, so i runs from 1 to Count and the bar fills exactly.
         frm.progress.Maximum = mvarTasksToExport.Count
 
+        ' Any error ends the run at Failed, which still saves the records committed before it.
+        On Error GoTo Failed
         For i = 1 To mvarTasksToExport.Count
             ' DoEvents lets the dialog's stop button reach OnStop. The flag is checked before each
             ' task, so the task in progress always finishes.
@@ -142,7 +144,8 @@ Public Class ClearQuestExporter
         Next
 
         ' Saves only when a new record was committed. Unlinking broken tasks alone does not
-        ' trigger a save.
+        ' trigger a save. An error ends the run here too, so committed records keep their links.
+SaveChanges:
         If changesMade Then mvarProjectProxy.Save("strSave", "strExportSave")
 
 GoHere:
@@ -153,7 +156,7 @@ Failed:
         frm.LogMessage(I18N.ResStringFormatted("errExportError", Err.Number, Err.Description), False)
         On Error Resume Next
         Err.Clear()
-        GoTo GoHere
+        GoTo SaveChanges
 
     End Function
 

@@ -200,7 +200,9 @@ Module ClearQuestInterface
             Dim queriedOK As Boolean
             Dim validrecordtypes As Object
             validrecordtypes = GetValidEntityDefNames(sess, countrecordtypes, queriedOK)
-            If queriedOK Then
+            If queriedOK And countrecordtypes < 1 Then
+                MsgBox(I18N.ResString("errNoValidRecordTypes"), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, I18N.ResString("strAppName"))
+            ElseIf queriedOK Then
                 UpdateRecordTypeList(proxy, validrecordtypes)
                 MsgBox(I18N.ResString("strUpdatedRecordTypes"), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, I18N.ResString("strAppName"))
             Else

@@ -155,7 +155,7 @@ Public Class ClearQuestSynchronizer
 
             ' The record is committed only when Synchronize succeeds and ClearQuest data actually
             ' changed. Every other outcome reverts, so no record is left open for edit.
-            If direction <> 2 And taskproxy.EditEntity() Then
+            If direction <> 2 AndAlso taskproxy.EditEntity() Then
                 If taskproxy.Synchronize(frm, direction) Then
                     If taskproxy.CQChanged Then
                         taskproxy.CommitEntity(frm, False)
@@ -176,6 +176,11 @@ Public Class ClearQuestSynchronizer
             End If
 
 NextTask:
+            ' An error that jumped here is logged, and a record it left open for edit is reverted.
+            If Err.Number <> 0 Then
+                frm.LogMessage(I18N.ResStringFormatted("errSynchronizeError", taskproxy.CQEntityID, Err.Number, Err.Description), False)
+                taskproxy.RevertEntity()
+            End If
             ' Clears an error that jumped here, so the handler also catches a later task's error.
             On Error GoTo -1
         Next

@@ -251,7 +251,7 @@ CauseError:
                 ' differs in format is not rewritten.
                 mspv = Format$(d, "yyyy-MM-dd HH:mm:ss")
                 'if the changes should not be doen (in seconds), skip.
-                If mspv = MSPValue Then GoTo Nochange
+                If IsDate(MSPValue) AndAlso mspv = Format$(CDate(MSPValue), "yyyy-MM-dd HH:mm:ss") Then GoTo Nochange
                 newd = Format$(d, "General Date")
                 On Error GoTo Failure
                 MSPValue = newd
@@ -270,7 +270,7 @@ mspDateError:
         'if we're here, then we don't yet synchronize this type of field
         Exit Function
 Failure:
-        ' Only error 1101 produces a log entry. Other errors leave without one.
+        ' Error 1101 gets its own log entry; any other error is logged as it is.
         If Err.Number = 1101 Then
             ' MSP will not let you modify certain fields for a summary task, so don't
             ' even trie
@@ -285,6 +285,8 @@ Failure:
             End If
             'clear whatever error occured because we already handled it
             Err.Clear()
+        ElseIf Err.Number <> 0 Then
+            frm.LogMessage(I18N.ResStringFormatted("errGeneral", Err.Number, Err.Description) & vbCrLf, False)
         End If
 
         Exit Function
@@ -335,7 +337,8 @@ Nochange:
                 ' Dates go to ClearQuest as "yyyy-MM-dd HH:mm:ss". Text that will not convert is
                 ' sent as "", which empties the ClearQuest field.
                 mspv = Format$(CType(mspv, Date), "yyyy-MM-dd HH:mm:ss")
-                ' Jumps past the handler so a good date is not blanked.
+                ' Disarms the handler and jumps past it, so a later error cannot blank a good date.
+                On Error GoTo 0
                 GoTo ShouldBeOK
 cqDateError:
                 mspv = ""

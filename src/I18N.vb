@@ -99,7 +99,7 @@ InitI18nErrorHandler:
                         tmp = tmp & inserts(j - 1)
                     End If
                     ConsumeFormatSpec(fstr, pos)
-                    src = pos + 1
+                    src = pos
 
                 Case "n", "N"
                     src = pos + 1
@@ -126,7 +126,7 @@ InitI18nErrorHandler:
         IsInteger = (48 <= code And code < 58)
     End Function
 
-    Private Function ConsumeInteger(ByVal formatStr As String, ByVal pos As Long) As Long
+    Private Function ConsumeInteger(ByVal formatStr As String, ByRef pos As Long) As Long
         Dim code As Integer
         Dim val As Integer
         Dim digchar As String
@@ -147,7 +147,7 @@ InitI18nErrorHandler:
         ConsumeInteger = val
     End Function
 
-    Private Sub ConsumeFormatSpec(ByVal formatStr As String, ByVal pos As Long)
+    Private Sub ConsumeFormatSpec(ByVal formatStr As String, ByRef pos As Long)
         'This sub is for consumption of screen position and location information
         'embedded in the resource string.
 
@@ -176,7 +176,7 @@ InitI18nErrorHandler:
         Dim ctrl As System.Windows.Forms.Control
 
         FontID = ResString("strFontID")
-        Trim(FontID)
+        FontID = Trim(FontID)
         Charset = ResString("strCharsetID")
 
         ' If there is no font resource, the form is left unchanged.

@@ -1703,8 +1703,8 @@ ReportUnknown:
             If fm.MSPField = MSPField And fm.CQRecordType = CQRecordType Then Exit For
         Next
         ' If the loop found no match, fm holds the last mapping enumerated, so this test is what
-        ' detects that the field is not mapped.
-        If Not fm.MSPField = MSPField Then Return Nothing
+        ' detects that the field is not mapped for this record type.
+        If Not (fm.MSPField = MSPField And fm.CQRecordType = CQRecordType) Then Return Nothing
 
         'get the list of choices for the field
         Dim entity As ClearQuestOleServer.OAdEntity
@@ -2668,10 +2668,21 @@ ApplyDefaultFieldMapping:
                     split = True
                 Else
                     SetCustomProperty(PROJ_CQ_RECORD_TYPES & propindex, splitstring)
+                    propindex += 1
                 End If
-                propindex += 1
             Loop
         End If
+
+        ' Removes the parts left over from a longer list, as WriteTaskFieldMappings does; the error
+        ' from the first missing part ends the loop.
+        On Error GoTo errclear
+        Dim props As Object = mvarProject.CustomDocumentProperties()
+        Do
+            props(PROJ_CQ_RECORD_TYPES & propindex).Delete()
+            propindex += 1
+        Loop
+
+errclear:
     End Function
     ''' <summary>
     ''' Joins the base property with parts 2, 3, ... up to the first missing number, then splits the

@@ -321,6 +321,8 @@ HandleErr:
 
             If pairpos > 0 Then
                 fldid = Mid(thisseg, 1, pairpos - 1)
+            Else
+                fldid = Nothing
             End If
 
             chksum = Mid(thisseg, pairpos + 1)
@@ -771,9 +773,11 @@ errout:
             CQChanged = True
             ' All assignments are removed before a resource is chosen. A cancelled choice below
             ' therefore leaves the task with none.
-            For Each assignment In mvarTask.Assignments
-                assignment.Delete()
-            Next
+            ' The first one is deleted until none is left, since deleting while walking the
+            ' collection would skip every other one.
+            Do While mvarTask.Assignments.Count > 0
+                mvarTask.Assignments(1).Delete()
+            Loop
 
 
             If currowner = "" Then

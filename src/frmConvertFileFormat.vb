@@ -111,6 +111,8 @@ Public Class frmConvertFileFormat
 			If Not str = "" Then Exit Sub
 
 NextTest1:
+			' Clears an error that jumped here, so the next handler is armed.
+			On Error GoTo -1
 			'Too dangerous to map fields that can be selected only
 			'from a list of values.
 			On Error GoTo NextTest2
@@ -119,6 +121,7 @@ NextTest1:
 			If Not str = "" Then Exit Sub
 
 NextTest2:
+			On Error GoTo -1
 			'Too dangerous to map fields that already contain user-supplied
 			'data.
 			On Error GoTo SafeToMap

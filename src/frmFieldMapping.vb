@@ -94,7 +94,7 @@ Public Class frmFieldMapping
     End Sub
 
     Private Sub btnAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAdd.Click
-        ' An error anywhere ends the handler with no message, and steps already done are not
+        ' An error anywhere ends the handler with a message, and steps already done are not
         ' undone.
         On Error GoTo ErrHandler
 
@@ -134,7 +134,9 @@ Public Class frmFieldMapping
             mvarAddedMapping = True
         End If
 ErrHandler:
-
+        If Err.Number <> 0 Then
+            MsgBox(I18N.ResStringFormatted("errGeneral", Err.Number, Err.Description), MsgBoxStyle.OkOnly, I18N.ResString("strAppName"))
+        End If
     End Sub
 
     Private Sub PopulateParentChildData()
@@ -230,10 +232,10 @@ ErrHandler:
                 If strCQFieldName IsNot Nothing Then
                     If MsgBox(I18N.ResStringFormatted("strConfirmMappingDeletion", strCQFieldName, strMSPFieldName), vbYesNo, I18N.ResString("strAppName")) = MsgBoxResult.Yes Then
                         Dim tfm As FieldMapping
-                        ' Item text is "RecordType.Field". The loop finds the mapping whose field,
-                        ' prefixed with the current type, matches it.
+                        ' Item text is "RecordType.Field". The loop finds the mapping whose record
+                        ' type and field match it.
                         For Each tfm In mvarProjectProxy.TaskFieldMappings.Values
-                            If (mvarCurrentCQRecordType & "." & tfm.CQField) = strCQFieldName Then
+                            If (tfm.CQRecordType & "." & tfm.CQField) = strCQFieldName Then
                                 Exit For
                             End If
                         Next

@@ -110,7 +110,12 @@ Public Class frmProgress
       btnSaveLog.Enabled = False
       btnClose.Enabled = False
       btnStartStop.Text = ResString("strStop")
-      Actor.OnStart(Me)
+      ' An error that escapes the run is logged, so the dialog can still be saved and closed.
+      Try
+        Actor.OnStart(Me)
+      Catch
+        LogMessage(ResStringFormatted("errGeneral", Err.Number, Err.Description) & vbCrLf)
+      End Try
       mvarStarted = False
       btnSaveLog.Enabled = True
       btnClose.Enabled = True

@@ -48,16 +48,16 @@ Public Class frmSelectTaskColumns
         lstSelectedData = New Hashtable
         lstAvailableData = New Hashtable
 
-        ' Must follow the Hashtable creation, because LoadTaskField adds to both tables.
-        InitializeListBoxes()
-
-        '  The IDs to assign to the CQ fields- set them to zero to indicate that this
-        '  whole process is being done for the first time
+        '  The IDs to assign to the CQ fields- set them to zero before loading, which fills in
+        '  the slots of fields already named for them
         taskCQID = 0
         taskCQType = 0
         taskCQData = 0
         taskCQData2 = 0
         taskCQData3 = 0
+
+        ' Must follow the Hashtable creation, because LoadTaskField adds to both tables.
+        InitializeListBoxes()
 
         '  Hide buttons that aren't needed yet
         btnHelp.Hide()
@@ -165,6 +165,8 @@ Public Class frmSelectTaskColumns
                     Exit Sub
                 End If
 NextStep:
+                ' Clears an error that jumped here, so the next handler is armed.
+                On Error GoTo -1
                 '  Does the field have a valid lookup table (may not be its type)?
                 On Error GoTo NextStep2
                 strFormula = mvarApp.CustomFieldValueListGetItem( _
@@ -174,6 +176,7 @@ NextStep:
                     Exit Sub
                 End If
 NextStep2:
+                On Error GoTo -1
                 '  Does any task have a filled-in value?
                 On Error GoTo NextStep3
                 ' Stops at the first task with a non-empty value. Nothing entries in the Tasks

@@ -1216,6 +1216,13 @@ Namespace MSProject
             End Get
         End Property
 
+        ''' <summary>The assignment at Index, counted from 1.</summary>
+        Default Public ReadOnly Property Item(ByVal Index As Integer) As Assignment
+            Get
+                Return mTask.AssignmentList(Index - 1)
+            End Get
+        End Property
+
         Public Function GetEnumerator() As IEnumerator(Of Assignment) Implements IEnumerable(Of Assignment).GetEnumerator
             Return New List(Of Assignment)(mTask.AssignmentList).GetEnumerator()
         End Function

@@ -6,6 +6,12 @@ Public Class LinkTests
         "<customField field=""pjTaskText1"" name=""Notes"" formula=""""/><customField field=""pjTaskText2"" name="""" formula=""[Name]""/>" &
         "<customField field=""pjTaskText3"" name="""" formula=""""><value>v</value></customField></customFields></plan>"
 
+    ' Text1 to Text4 and Text6 named for the link data, ID and type the other way round.
+    Private Const NamedFields As String = "<plan><tasks><task name=""A""/></tasks><customFields>" &
+        "<customField field=""pjTaskText1"" name=""CQ Record Type"" formula=""""/><customField field=""pjTaskText2"" name=""CQ Record ID"" formula=""""/>" &
+        "<customField field=""pjTaskText3"" name=""CQ Data"" formula=""""/><customField field=""pjTaskText4"" name=""CQ Data2"" formula=""""/>" &
+        "<customField field=""pjTaskText6"" name=""CQ Data3"" formula=""""/></customFields></plan>"
+
     <Fact>
     Public Sub LinkSetsUpFiveFreeTextFieldsAndWritesTheLinkData()
         Using host As New Host(UsedFields)
@@ -38,6 +44,12 @@ Public Class LinkTests
             Dim fields = plan...<customField>.ToDictionary(Function(c) c.@field)
             Assert.Equal({"CQ Record ID", "CQ Record Type", "CQ Data", "CQ Data2", "CQ Data3"}, {5, 6, 7, 8, 9}.Select(Function(n) fields("pjTaskText" & n).@name))
             Assert.Equal({"Activity", "Task"}, fields("pjTaskText6").<value>.Select(Function(v) v.Value))
+        End Using
+        ' Fields already named for the link data keep their places; OK takes them as they are.
+        Using host As New Host(NamedFields)
+            host.Click("ClearQuestLink", DialogDriver.Click("btnOK"), DialogDriver.Answer(DialogResult.OK))
+            Dim p = Props(host.Close())
+            Assert.Equal({"188743734", "188743731", "188743737", "188743740", "188743746"}, {p("TID"), p("Type"), p("Data"), p("Data2"), p("Data3")})
         End Using
         ' Cancel, or a database without the package, leaves the plan unlinked.
         Using host As New Host(Host.Plan("A"))
@@ -76,6 +88,15 @@ Public Class LinkTests
             Assert.Equal(11, Host.Mappings(plan).Where(Function(m) m.StartsWith("Bug.")).Count())
             Assert.Equal(33, Host.Mappings(plan).Distinct().Count())
             Assert.Equal({"Activity", "Task", "Bug"}, plan...<customField>.First(Function(c) c.@field = "pjTaskText2").<value>.Select(Function(v) v.Value))
+        End Using
+        ' A database without the package leaves the record types as they were.
+        Dim none = Host.Sample()
+        none.Root.<package>.Remove()
+        Using host As New Host(linked.ToString(), none)
+            Assert.Contains("no record types that can be linked", host.Click("ClearQuestUpdate", DialogDriver.Answer(DialogResult.OK)).Seen(0))
+            Dim plan = host.Close()
+            Assert.Equal({"Activity", "Task"}, plan...<customField>.First(Function(c) c.@field = "pjTaskText2").<value>.Select(Function(v) v.Value))
+            Assert.Equal("Activity Task ", Props(plan)("CQRecordTypes"))
         End Using
         ' Linked to another database: No leaves the plan unconnected and ends the job; Yes goes on with SAMPL.
         linked...<property>.First(Function(e) e.@name.EndsWith(":DB")).@value = "OTHER"
@@ -116,6 +137,17 @@ Public Class LinkTests
             Assert.Equal(22, Dump(again).Count)
             Assert.Equal(Dump(r), Dump(again))
             Assert.Equal("Parent/False", again.CQParentReferenceField & "/" & again.ParentChildMappingEnabled)
+            ' Likewise a record type list over 255 characters, then a short one.
+            For i = 1 To 30
+                again.AddCQRecordType("RecordType" & i)
+            Next
+            again.WriteProperties()
+            Dim longer = Reopen(host)
+            Assert.Equal(33, longer.CQRecordTypes.Count)
+            longer.ClearCQRecordTypes()
+            longer.AddCQRecordType("Activity")
+            longer.WriteProperties()
+            Assert.Equal({"Activity"}, Reopen(host).CQRecordTypes.Cast(Of String)())
         End Using
     End Sub
 

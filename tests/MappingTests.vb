@@ -138,6 +138,35 @@ Public Class MappingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AMappingIsFoundByItsRecordTypeAndField()
+        Using host As New Host(Host.Plan("Design"))
+            host.Link()
+            ' Priority mapped for both types: deleting Task's clears Text8's name and leaves Text7's.
+            Dim proxy As New CQMSPInt.ProjectProxy(host.Project)
+            proxy.AddTaskFieldMapping("Activity", "Priority", 188743747, 1, 1)
+            proxy.AddTaskFieldMapping("Task", "Priority", 188743748, 1, 1)
+            proxy.SetFieldName(188743747, "CQ Priority")
+            proxy.SetFieldName(188743748, "CQ Priority")
+            proxy.WriteTaskFieldMappings()
+            host.Click("ClearQuestMapping",
+                Script(Sub(f)
+                           CType(DialogDriver.Find(f, "cbxCQRecordType"), ComboBox).SelectedItem = "Task"
+                           Pick(f, "Task.Priority")
+                           Click(f, "btnDelete")
+                       End Sub,
+                       Sub(f) Click(f, "btnClose")),
+                DialogDriver.Answer(DialogResult.Yes))
+            Assert.Equal({"CQ Priority", ""}, {host.App.CustomFieldGetName(188743747), host.App.CustomFieldGetName(188743748)})
+            ' A Project field mapped only for another type gets no value list.
+            proxy = New CQMSPInt.ProjectProxy(host.Project)
+            proxy.TaskFieldMappings.Clear()
+            proxy.AddTaskFieldMapping("Task", "Priority", 188743749, 1, 1)
+            proxy.SetValidFieldValues("Activity", 188743749)
+            Assert.Empty(host.Close()...<customField>.Where(Function(c) c.@field = "pjTaskText9").<value>)
+        End Using
+    End Sub
+
     Private Shared Function Pairs(ByVal fields As Hashtable) As IEnumerable(Of String)
         Return fields.Keys.Cast(Of String)().Select(Function(k) k & "=" & CInt(fields(k))).OrderBy(Function(s) s, StringComparer.Ordinal)
     End Function

@@ -17,6 +17,9 @@ Public Class RuleTests
         Assert.Equal("5 then 3", CQMSPInt.I18N.FormatString("%2 then %1", inserts, 2))
         ' A placeholder past the inserts given, or %0, adds nothing.
         Assert.Equal("a  b ", CQMSPInt.I18N.FormatString("a %3 b %0", inserts, 2))
+        ' A number of two digits is one placeholder, and a field between exclamation marks is skipped.
+        Dim ten() As Object = {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j"}
+        Assert.Equal("j and a end", CQMSPInt.I18N.FormatString("%10 and %1!s! end", ten, 10))
     End Sub
 
     <Fact>

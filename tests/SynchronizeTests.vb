@@ -149,8 +149,15 @@ Public Class SynchronizeTests
                                     {"Activity:SAMPL00000005", "Activity:SAMPL00000004", "Activity:SAMPL00000008", "Task:SAMPL00000006"}, d, True, False)
             Edit(host, "SAMPL00000004", "Parent", "SAMPL00000009")
             Edit(host, "SAMPL00000006", "Parent", Nothing)
-            Assert.Contains("Record SAMPL00000005 could not be found in ClearQuest", Sync(host, "rbtnBoth"))
+            Dim log = Sync(host, "rbtnBoth")
+            Assert.Contains("Record SAMPL00000005 could not be found in ClearQuest", log)
+            Assert.Contains("Record SAMPL00000004 was not synchronized because of an unexpected error", log)
+            Assert.Contains("Record SAMPL00000008 was not synchronized because of an unexpected error", log)
             Assert.Equal({"P/1", "C1/2", "C2/2", "Design review/1"}, Outline(host))
+        End Using
+        ' A record type the database lacks fails before the task's own handler: the run ends logged, and the dialog can close.
+        Using host As Host = Linked({"'X'"}, {"Bogus:SAMPL00000004"}, baseline:=False)
+            Assert.Contains("An unexpected error occurred.", Sync(host, "rbtnBoth"))
         End Using
     End Sub
 
