@@ -118,6 +118,8 @@ Public Class ClearQuestSynchronizer
 
             taskproxy = New TaskProxy(task, mvarProjectProxy)
 
+            ' From here on, an error skips the rest of this task instead of ending the whole run.
+            On Error GoTo NextTask
             '
             ' We don't create the task entity here
             ' Try to load it
@@ -140,8 +142,6 @@ Public Class ClearQuestSynchronizer
                 GoTo NextTask
             End If
 
-            ' From here on, an error skips the rest of this task instead of ending the whole run.
-            On Error GoTo NextTask
             taskproxy.Entity = CType(mvarProjectProxy.Session, ClearQuestOleServer.IOAdSession).GetEntity( _
                 taskproxy.CQEntityDef, taskproxy.CQEntityID)
 

@@ -155,9 +155,10 @@ Public Class SynchronizeTests
             Assert.Contains("Record SAMPL00000008 was not synchronized because of an unexpected error", log)
             Assert.Equal({"P/1", "C1/2", "C2/2", "Design review/1"}, Outline(host))
         End Using
-        ' A record type the database lacks fails before the task's own handler: the run ends logged, and the dialog can close.
-        Using host As Host = Linked({"'X'"}, {"Bogus:SAMPL00000004"}, baseline:=False)
-            Assert.Contains("An unexpected error occurred.", Sync(host, "rbtnBoth"))
+        ' A record type the database lacks fails while the record is looked up, whichever task comes first.
+        Using host As Host = Linked({"'A'", "'X'"}, {"Activity:SAMPL00000005", "Bogus:SAMPL00000004"}, baseline:=False)
+            Assert.Contains("Record SAMPL00000004 was not synchronized because of an unexpected error", Sync(host, "rbtnBoth"))
+            Assert.Equal({"User documentation/1", "X/1"}, Outline(host))
         End Using
     End Sub
 
