@@ -41,7 +41,7 @@ Module CRC
 
     Public Function AddCrc32(ByVal Item As String, ByVal Crc32 As Integer) As _
         Integer
-        Dim Byte_Renamed As Byte
+        Dim CharByte As Byte
         Dim Index As Integer
         Dim Shifted As Integer
         Dim Modulo As Integer
@@ -52,12 +52,12 @@ Module CRC
         For Index = 1 To Len(Item)
             ' Each character contributes one byte from Asc, so results follow the current ANSI
             ' code page.
-            Byte_Renamed = Asc(Mid(Item, Index, 1))
+            CharByte = Asc(Mid(Item, Index, 1))
             ' Same logical shift, by 8 bits: the low byte is dropped and the top byte cleared.
             Shifted = Crc32 And &HFFFFFF00
             Shifted = Shifted \ &H100 And &HFFFFFF
             Modulo = Crc32 And &HFF
-            Modulo = Modulo Xor Byte_Renamed
+            Modulo = Modulo Xor CharByte
             Lookup = Crc32Table(Modulo)
             Crc32 = Shifted Xor Lookup
         Next

@@ -39,13 +39,13 @@ Public Class ProjectProxy
     Private mvarTaskFieldMappings As New Hashtable
     ''' <summary>
     ''' Project field IDs in the order they were first mapped, with no duplicates. The eleven
-    ''' default fields enter only as one block, appended by AddTaskFieldMapping1.
+    ''' default fields enter only as one block, appended by AddDefaultTaskFieldMappingSequence.
     ''' </summary>
     Private mvarTaskFieldMappingSequence As New ArrayList
     ''' <summary>
-    ''' The fixed order of the eleven default fields, filled by AddTaskFieldMapping1.
+    ''' The fixed order of the eleven default fields, filled by AddDefaultTaskFieldMappingSequence.
     ''' </summary>
-    Private mvarTaskFieldMappingSequence1 As New ArrayList
+    Private mvarDefaultTaskFieldMappingSequence As New ArrayList
     Private mvarCQParentReferenceField As String
     Private mvarParentChildMappingEnabled As Boolean
     ''' <summary>
@@ -194,9 +194,9 @@ Public Class ProjectProxy
             Return mvarTaskFieldMappingSequence
         End Get
     End Property
-    Public ReadOnly Property TaskFieldMappingSequence1() As ArrayList
+    Public ReadOnly Property DefaultTaskFieldMappingSequence() As ArrayList
         Get
-            Return mvarTaskFieldMappingSequence1
+            Return mvarDefaultTaskFieldMappingSequence
         End Get
     End Property
     Public ReadOnly Property CQRecordTypes() As ArrayList
@@ -526,7 +526,7 @@ nextentry:
     ''' it.
     ''' </summary>
     Public Function WriteTaskFieldMappings()
-        Dim oTimeStamp As Object
+        Dim oProperties As Object
         Dim de As IDictionaryEnumerator
         Dim mappings As String
         Dim propindex As Integer
@@ -580,9 +580,9 @@ nextentry:
         ' the error from that missing part is the loop's only exit. For a short string propindex
         ' is still 2, so every numbered part is removed. Without this step, ReadTaskFieldMappings
         ' would append stale parts left by an earlier, longer string.
-        oTimeStamp = mvarProject.CustomDocumentProperties()
+        oProperties = mvarProject.CustomDocumentProperties()
         Do
-            oTimeStamp(PROJ_TASK_FIELD_MAPPING & propindex).Delete()
+            oProperties(PROJ_TASK_FIELD_MAPPING & propindex).Delete()
             propindex = propindex + 1
         Loop
 
@@ -614,16 +614,16 @@ errclear:
         'or Nothing if it does not exist
 
         Dim oCustomProperty As Object
-        Dim oTimeStamp As Object
+        Dim oProperties As Object
         Dim x As Integer
         Dim strPropertyName As String
 
         On Error GoTo errclear
 
-        oTimeStamp = mvarProject.CustomDocumentProperties
+        oProperties = mvarProject.CustomDocumentProperties
         x = 1
         Do Until strPropertyName = propname
-            oCustomProperty = oTimeStamp.Item(x)
+            oCustomProperty = oProperties.Item(x)
             strPropertyName = oCustomProperty.Name
             x = x + 1
         Loop
@@ -650,11 +650,11 @@ errclear:
         'setting its value to value
 
         Dim oProperty As Object
-        Dim oTimeStamp As Object
+        Dim oProperties As Object
 
         On Error GoTo errclear
-        oTimeStamp = mvarProject.CustomDocumentProperties
-        oProperty = oTimeStamp(propname)
+        oProperties = mvarProject.CustomDocumentProperties
+        oProperty = oProperties(propname)
         oProperty.Delete()
         oProperty = Nothing
 
@@ -664,9 +664,9 @@ errclear:
         On Error GoTo 0
         'new property
         If VarType(value) = VariantType.String Then
-            oProperty = oTimeStamp.Add(propname, False, Office.MsoDocProperties.msoPropertyTypeString, value)
+            oProperty = oProperties.Add(propname, False, Office.MsoDocProperties.msoPropertyTypeString, value)
         ElseIf VarType(value) = VariantType.Integer Then
-            oProperty = oTimeStamp.Add(propname, False, Office.MsoDocProperties.msoPropertyTypeNumber, value)
+            oProperty = oProperties.Add(propname, False, Office.MsoDocProperties.msoPropertyTypeNumber, value)
         End If
     End Function
 
@@ -744,7 +744,7 @@ errclear:
         ' per instance, however many record types receive the defaults. Example: two record types
         ' with all defaults push the count to 22, but the block is added only at the eleventh.
         If defaultfieldcount = 11 Then
-            AddTaskFieldMapping1()
+            AddDefaultTaskFieldMappingSequence()
         End If
 
         Return True
@@ -1097,7 +1097,7 @@ Report:
         Dim rectypecount As Integer
         Dim foundrecs As New Hashtable
         Dim Rez As New Hashtable
-        Dim mvartype As Integer
+        Dim reftype As Integer
 
         sess = Session()
 
@@ -1134,9 +1134,9 @@ Report:
             'if the field exists in every rectype we will add it to the rez list if the field is in the
             'scope of entitys for which we are hinting
             If MultiRefs Then
-                mvartype = 6
+                reftype = 6
             Else
-                mvartype = 5
+                reftype = 5
             End If
             For Each fieldname In foundrecs.Keys
                 If foundrecs(fieldname) = rectypecount Then
@@ -1144,7 +1144,7 @@ Report:
                     ' counted in every type exists there, so its type and its referenced
                     ' definition are read from it.
                     fdtype = OAdEntityDef.GetFieldDefType(fieldname)
-                    If fdtype = mvartype Then
+                    If fdtype = reftype Then
                         'the field is a reference or multiref
 
                         'verify that the referenced type is in the scope of entities which we are syncing
@@ -2676,9 +2676,9 @@ ApplyDefaultFieldMapping:
         ' Removes the parts left over from a longer list, as WriteTaskFieldMappings does; the error
         ' from the first missing part ends the loop.
         On Error GoTo errclear
-        Dim props As Object = mvarProject.CustomDocumentProperties()
+        Dim oProperties As Object = mvarProject.CustomDocumentProperties()
         Do
-            props(PROJ_CQ_RECORD_TYPES & propindex).Delete()
+            oProperties(PROJ_CQ_RECORD_TYPES & propindex).Delete()
             propindex += 1
         Loop
 
@@ -2741,23 +2741,23 @@ nextrecordtype:
     ''' <summary>
     ''' Appends the eleven default fields to both sequences in this fixed order. Returns True.
     ''' </summary>
-    Public Function AddTaskFieldMapping1() As Boolean
-        mvarTaskFieldMappingSequence1.Add(188743694) 'strpjTaskName
-        mvarTaskFieldMappingSequence1.Add(188743680) 'strpjTaskWork
-        mvarTaskFieldMappingSequence1.Add(188743716) 'strpjTaskFinish
-        mvarTaskFieldMappingSequence1.Add(188743715) 'strpjTaskStart
-        mvarTaskFieldMappingSequence1.Add(188743709) 'strpjTaskDuration
-        mvarTaskFieldMappingSequence1.Add(188743684) 'strpjTaskRemainingWork
-        mvarTaskFieldMappingSequence1.Add(188743711) 'strpjTaskRemainingDuration
-        mvarTaskFieldMappingSequence1.Add(188743708) 'strpjTaskActualDuration
-        mvarTaskFieldMappingSequence1.Add(188743682) 'strpjTaskActualWork
-        mvarTaskFieldMappingSequence1.Add(188743721) 'strpjTaskActualStart
-        mvarTaskFieldMappingSequence1.Add(188743722) 'strpjTaskActualFinish
+    Public Function AddDefaultTaskFieldMappingSequence() As Boolean
+        mvarDefaultTaskFieldMappingSequence.Add(188743694) 'strpjTaskName
+        mvarDefaultTaskFieldMappingSequence.Add(188743680) 'strpjTaskWork
+        mvarDefaultTaskFieldMappingSequence.Add(188743716) 'strpjTaskFinish
+        mvarDefaultTaskFieldMappingSequence.Add(188743715) 'strpjTaskStart
+        mvarDefaultTaskFieldMappingSequence.Add(188743709) 'strpjTaskDuration
+        mvarDefaultTaskFieldMappingSequence.Add(188743684) 'strpjTaskRemainingWork
+        mvarDefaultTaskFieldMappingSequence.Add(188743711) 'strpjTaskRemainingDuration
+        mvarDefaultTaskFieldMappingSequence.Add(188743708) 'strpjTaskActualDuration
+        mvarDefaultTaskFieldMappingSequence.Add(188743682) 'strpjTaskActualWork
+        mvarDefaultTaskFieldMappingSequence.Add(188743721) 'strpjTaskActualStart
+        mvarDefaultTaskFieldMappingSequence.Add(188743722) 'strpjTaskActualFinish
 
         ' Indexes 0 to 10 cover the eleven entries just added. A second call would append another
         ' eleven to both lists.
         For i As Integer = 0 To 10
-            TaskFieldMappingSequence.Add(TaskFieldMappingSequence1(i))
+            TaskFieldMappingSequence.Add(DefaultTaskFieldMappingSequence(i))
         Next
         Return True
     End Function

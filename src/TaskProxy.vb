@@ -606,7 +606,7 @@ errorcond:
         Dim myactrecid As Long
         Dim cqrecord As String
         Dim myowner As String
-        Dim frm2 As frmProgress
+        Dim frmPullLog As frmProgress
 
 
         On Error GoTo CleanUp
@@ -651,7 +651,7 @@ errorcond:
         mvarEntity = mvarProjectProxy.Session.GetEntity(entdefname, cqrecord)
         Dim tempstr As String
 
-        frm2 = New frmProgress
+        frmPullLog = New frmProgress
         ' Only fields whose ClearQuest value differs from the cached one are pulled back into the
         ' task. These pulls log to a separate frmProgress, not to frm.
         For Each fpx In mvarFieldProxies.Values
@@ -661,13 +661,13 @@ errorcond:
             If fpx.CQValue <> tempstr Then
 
                 fpx.CQValue = tempstr
-                fpx.PullFromCQ(frm2)
+                fpx.PullFromCQ(frmPullLog)
 
             End If
         Next
 
         If mvarOwner <> ClearQuestInterface.GetEntityFieldString(mvarEntity, "Owner") Then
-            If Not PullOwnerFromCQ(frm2) Then
+            If Not PullOwnerFromCQ(frmPullLog) Then
                 Return False
             End If
         End If
