@@ -70,7 +70,7 @@ Public Class ClearQuestSynchronizer
         Dim ordinal As Integer
         Dim task As MSProject.Task
         Dim taskproxy As TaskProxy = New TaskProxy
-        Dim direction As Integer = 0
+        Dim direction As Integer = CQMSPInt.TaskProxy.SYNCH_BIDIRECTIONAL
         Dim cursor As System.Windows.Forms.Cursor
 
         '
@@ -92,9 +92,9 @@ Public Class ClearQuestSynchronizer
         ' direction 0 exchanges both ways, 1 sends nothing to Project, 2 sends nothing to
         ' ClearQuest.
         If frm.rbtnCQOnly.Checked Then
-            direction = 1 ' no data to MSP
+            direction = CQMSPInt.TaskProxy.SYNCH_TO_CLEARQUEST ' no data to MSP
         ElseIf frm.rbtnMSPOnly.Checked Then
-            direction = 2 ' no data to ClearQuest
+            direction = CQMSPInt.TaskProxy.SYNCH_TO_MSPROJECT ' no data to ClearQuest
         End If
 
 
@@ -155,7 +155,7 @@ Public Class ClearQuestSynchronizer
 
             ' The record is committed only when Synchronize succeeds and ClearQuest data actually
             ' changed. Every other outcome reverts, so no record is left open for edit.
-            If direction <> 2 AndAlso taskproxy.EditEntity() Then
+            If direction <> CQMSPInt.TaskProxy.SYNCH_TO_MSPROJECT AndAlso taskproxy.EditEntity() Then
                 If taskproxy.Synchronize(frm, direction) Then
                     If taskproxy.CQChanged Then
                         taskproxy.CommitEntity(frm, False)
@@ -166,7 +166,7 @@ Public Class ClearQuestSynchronizer
                     taskproxy.RevertEntity()
                 End If
                 taskproxy.PackCQData(False)
-            ElseIf direction = 2 Then
+            ElseIf direction = CQMSPInt.TaskProxy.SYNCH_TO_MSPROJECT Then
                 taskproxy.Synchronize(frm, direction)
                 taskproxy.PackCQData(False)
             Else

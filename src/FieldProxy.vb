@@ -191,8 +191,8 @@ CauseError:
         Dim d As Date
         Dim args As Object()
 
-        ' Fields with this PjField value are never written from ClearQuest.
-        If MSPFieldID = CType(188743729, MSProject.PjField) Then
+        ' The resource names field is never written from ClearQuest.
+        If MSPFieldID = MSProject.PjField.pjTaskResourceNames Then
             Exit Function
         End If
 

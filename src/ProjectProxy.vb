@@ -732,9 +732,9 @@ errclear:
         ' never enter the sequence one by one; defaultfieldcount counts them instead. It is a
         ' static local, so it persists across calls on this instance and counts across all record
         ' types.
-        If mspfield = 188743694 Or mspfield = 188743680 Or mspfield = 188743716 Or mspfield = 188743715 Or mspfield = 188743709 _
-        Or mspfield = 188743684 Or mspfield = 188743711 Or mspfield = 188743708 Or mspfield = 188743682 Or mspfield = 188743721 _
-        Or mspfield = 188743722 Then
+        If mspfield = MSProject.PjField.pjTaskName Or mspfield = MSProject.PjField.pjTaskWork Or mspfield = MSProject.PjField.pjTaskFinish Or mspfield = MSProject.PjField.pjTaskStart Or mspfield = MSProject.PjField.pjTaskDuration _
+        Or mspfield = MSProject.PjField.pjTaskRemainingWork Or mspfield = MSProject.PjField.pjTaskRemainingDuration Or mspfield = MSProject.PjField.pjTaskActualDuration Or mspfield = MSProject.PjField.pjTaskActualWork Or mspfield = MSProject.PjField.pjTaskActualStart _
+        Or mspfield = MSProject.PjField.pjTaskActualFinish Then
             defaultfieldcount += 1
         ElseIf Not found Then
             mvarTaskFieldMappingSequence.Add(mspfield)
@@ -1055,7 +1055,7 @@ errsave:
         For Each fieldname In OAdEntityDef.GetFieldDefNames()
             If Not ClearQuestTaskFieldIsMapped(EntityDefName, fieldname) Then
                 fdtype = OAdEntityDef.GetFieldDefType(fieldname)
-                If fdtype = 1 Or fdtype = 3 Or fdtype = 4 Then
+                If fdtype = DTYPE_STRING Or fdtype = DTYPE_INT Or fdtype = DTYPE_DATE_TIME Then
                     If firstmapped = True Then
                         'We have to get an entity because the Session.GetFieldChoiceList()
                         'method doesn't seem to work
@@ -1068,7 +1068,7 @@ errsave:
                     If entity.GetFieldChoiceList(fieldname) Is Nothing Then
                         Rez.Add(fieldname, fdtype)
                     Else
-                        Rez.Add(fieldname, 20)
+                        Rez.Add(fieldname, DTYPE_SPECIAL)
                     End If
                 End If
             End If
@@ -2034,17 +2034,17 @@ ApplyDefaultFieldMapping:
         End If
 
         For Each rt In rtl
-            AddTaskFieldMapping(rt, "Headline", 188743694, 1, 1)
-            AddTaskFieldMapping(rt, "am_planned_work", 188743680, 1, 1)
-            AddTaskFieldMapping(rt, "am_planned_rem_work", 188743684, 1, 1)
-            AddTaskFieldMapping(rt, "am_planned_start_date", 188743715, 1, 4)
-            AddTaskFieldMapping(rt, "am_planned_end_date", 188743716, 1, 4)
-            AddTaskFieldMapping(rt, "am_planned_duration", 188743709, 1, 1)
-            AddTaskFieldMapping(rt, "am_planned_rem_duration", 188743711, 1, 1)
-            AddTaskFieldMapping(rt, "am_actual_start_date", 188743721, 1, 4)
-            AddTaskFieldMapping(rt, "am_actual_end_date", 188743722, 1, 4)
-            AddTaskFieldMapping(rt, "am_actual_work", 188743682, 1, 1)
-            AddTaskFieldMapping(rt, "am_actual_duration", 188743708, 1, 1)
+            AddTaskFieldMapping(rt, "Headline", MSProject.PjField.pjTaskName, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_planned_work", MSProject.PjField.pjTaskWork, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_planned_rem_work", MSProject.PjField.pjTaskRemainingWork, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_planned_start_date", MSProject.PjField.pjTaskStart, 1, DTYPE_DATE_TIME)
+            AddTaskFieldMapping(rt, "am_planned_end_date", MSProject.PjField.pjTaskFinish, 1, DTYPE_DATE_TIME)
+            AddTaskFieldMapping(rt, "am_planned_duration", MSProject.PjField.pjTaskDuration, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_planned_rem_duration", MSProject.PjField.pjTaskRemainingDuration, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_actual_start_date", MSProject.PjField.pjTaskActualStart, 1, DTYPE_DATE_TIME)
+            AddTaskFieldMapping(rt, "am_actual_end_date", MSProject.PjField.pjTaskActualFinish, 1, DTYPE_DATE_TIME)
+            AddTaskFieldMapping(rt, "am_actual_work", MSProject.PjField.pjTaskActualWork, 1, DTYPE_STRING)
+            AddTaskFieldMapping(rt, "am_actual_duration", MSProject.PjField.pjTaskActualDuration, 1, DTYPE_STRING)
         Next
     End Function
     ''' <summary>

@@ -193,13 +193,13 @@ Public Class TaskProxy
             ' Only mappings for this record type get a field proxy. That is why later lookups by
             ' mapping sequence can return Nothing.
             If mapping.CQRecordType = EntityDef Then
-                If mapping.DataType = 1 Then
+                If mapping.DataType = DTYPE_STRING Then
                     VarType = VariantType.String
-                ElseIf mapping.DataType = 3 Then
+                ElseIf mapping.DataType = DTYPE_INT Then
                     VarType = VariantType.Integer
-                ElseIf mapping.DataType = 5 Then
+                ElseIf mapping.DataType = DTYPE_PERCENTAGE Then
                     VarType = VariantType.UserDefinedType
-                ElseIf mapping.DataType = 4 Then
+                ElseIf mapping.DataType = DTYPE_DATE_TIME Then
                     VarType = VariantType.Date
                 Else
                     VarType = VariantType.String
@@ -781,7 +781,7 @@ errout:
 
 
             If currowner = "" Then
-                frm.LogMessage(I18N.ResStringFormatted("strImportCQChanged", "Owner", mvarProjectProxy.GetFieldName(188743694), currmspowner, currowner), True)
+                frm.LogMessage(I18N.ResStringFormatted("strImportCQChanged", "Owner", mvarProjectProxy.GetFieldName(PjField.pjTaskName), currmspowner, currowner), True)
                 Return True
             Else
                 ' With no resources in the project, every unmatched owner gets a new resource
@@ -817,7 +817,7 @@ errout:
                         End If
                     End If
                 End If
-                frm.LogMessage(I18N.ResStringFormatted("strImportCQChanged", "Owner", mvarProjectProxy.GetFieldName(188743694), currmspowner, currowner), True)
+                frm.LogMessage(I18N.ResStringFormatted("strImportCQChanged", "Owner", mvarProjectProxy.GetFieldName(PjField.pjTaskName), currmspowner, currowner), True)
                 mvarOwnerCRC = GenCrc32(currowner)
                 mvarTask.Assignments.Add(, res.ID)
                 Return True

@@ -91,7 +91,7 @@ Public Class frmConvertFileFormat
         LoadTaskField(188744016, "Text30")
 
 		' OK becomes usable only once two columns are selected.
-		btnOK.Enabled = (lstSelected.Items.Count >= 2)
+		btnOK.Enabled = (lstSelected.Items.Count >= NUM_REQUIRED_NEW_FIELDS)
 	End Sub
 
 	Private Sub LoadTaskField(ByVal id As Integer, ByVal name As String)
@@ -217,12 +217,12 @@ SafeToMap:
 		lstAvailable.Items.Insert(newIndex, item)
 		lstAvailableData.Add(item, id)
 
-		btnOK.Enabled = (lstSelected.Items.Count >= 2)
+		btnOK.Enabled = (lstSelected.Items.Count >= NUM_REQUIRED_NEW_FIELDS)
 	End Sub
 
 	Private Sub lstAvailable_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstAvailable.SelectedIndexChanged
 		' Selection is capped at two columns. A click beyond that only beeps.
-		If lstSelected.Items.Count >= 2 Then
+		If lstSelected.Items.Count >= NUM_REQUIRED_NEW_FIELDS Then
 			Beep()
 		Else
 			Dim index As Integer = lstAvailable.SelectedIndex
@@ -240,7 +240,7 @@ SafeToMap:
 			lstSelected.Items.Insert(newIndex, item)
 			lstSelectedData.Add(item, id)
 
-			btnOK.Enabled = (lstSelected.Items.Count >= 2)
+			btnOK.Enabled = (lstSelected.Items.Count >= NUM_REQUIRED_NEW_FIELDS)
 		End If
 	End Sub
 

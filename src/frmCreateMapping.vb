@@ -8,7 +8,7 @@ Partial Public Class frmCreateMapping
     Public CQField As String = ""
     Public MSPField As Integer = 0
     Public Master As Integer = 0
-    Public DType As Integer = 1
+    Public DType As Integer = DTYPE_STRING
     Private mvarProjectProxy As ProjectProxy
     Private mvarValidCQFields As System.Collections.Hashtable
     Private mvarValidMSPFields As System.Collections.Hashtable
@@ -71,8 +71,8 @@ Partial Public Class frmCreateMapping
                 ' An unmapped project field is offered when its type equals dtype, when it is type
                 ' 20 and dtype is not 4, or when it is type 5 and dtype is 3.
                 If mvarValidMSPFields.Item(fieldid) = dtype _
-                        Or (mvarValidMSPFields.Item(fieldid) = 20 And dtype <> 4) _
-                        Or (mvarValidMSPFields.Item(fieldid) = 5 And dtype = 3) Then
+                        Or (mvarValidMSPFields.Item(fieldid) = DTYPE_SPECIAL And dtype <> DTYPE_DATE_TIME) _
+                        Or (mvarValidMSPFields.Item(fieldid) = DTYPE_PERCENTAGE And dtype = DTYPE_INT) Then
                     fieldname = mvarProjectProxy.GetFieldName(fieldid)
                     lbxMSPFields.Items.Add(fieldname)
                 End If
@@ -112,16 +112,16 @@ Partial Public Class frmCreateMapping
             If rbtnMSP.Checked Then Master = 2
             'Set DType, the CQDatatype (TypeName) of the CQField
             '(MSP is implicitly compatible)
-            If mvarValidCQFields.Item(CQField) = 20 Then
-                DType = 1
+            If mvarValidCQFields.Item(CQField) = DTYPE_SPECIAL Then
+                DType = DTYPE_STRING
             Else
                 DType = CType(mvarValidCQFields.Item(CQField), Integer)
                 ' A type 3 field paired with a type 5 project field is stored as 5, matching the
                 ' pairing PopulateMSPFields allows.
-                If DType = 3 _
-                        And mvarValidMSPFields.Item(MSPField) = 5 Then
+                If DType = DTYPE_INT _
+                        And mvarValidMSPFields.Item(MSPField) = DTYPE_PERCENTAGE Then
                     'DType=3 maps to DType=5
-                    DType = 5
+                    DType = DTYPE_PERCENTAGE
                 End If
             End If
             Cancelled = False
@@ -139,13 +139,13 @@ Partial Public Class frmCreateMapping
         Dim dtype As Integer = CInt(mvarValidCQFields.Item(lbxCQFields.SelectedItem))
         Dim dtypename As String
         PopulateMSPFields(dtype)
-        If dtype = 3 Or dtype = 5 Then
+        If dtype = DTYPE_INT Or dtype = DTYPE_PERCENTAGE Then
             dtypename = I18N.ResString("strDataTypeInteger")
-        ElseIf dtype = 1 Then
+        ElseIf dtype = DTYPE_STRING Then
             dtypename = I18N.ResString("strDataTypeString")
-        ElseIf dtype = 4 Then
+        ElseIf dtype = DTYPE_DATE_TIME Then
             dtypename = I18N.ResString("strDataTypeDateTime")
-        ElseIf dtype = 20 Then
+        ElseIf dtype = DTYPE_SPECIAL Then
             dtypename = I18N.ResString("strDataTypeSpecial")
         Else
             dtypename = I18N.ResString("strDataTypeNA")
