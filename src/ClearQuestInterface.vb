@@ -109,9 +109,9 @@ Module ClearQuestInterface
         If fieldSelector.taskCQData <> proxy.TaskCQDataField Then
             ' Remove old column name if we added it
             If proxy.TaskCQDataField <> 0 Then
-                CType(projapp, MSProject._MSProject).CustomFieldRename(proxy.TaskCQDataField)
+                projapp.CustomFieldRename(proxy.TaskCQDataField)
             End If
-            CType(projapp, MSProject._MSProject).CustomFieldRename(fieldSelector.taskCQData)
+            projapp.CustomFieldRename(fieldSelector.taskCQData)
         End If
         If fieldSelector.taskCQData2 <> proxy.TaskCQDataField2 Then
             ' Remove old column name if we added it

@@ -292,7 +292,7 @@ Failure:
         Exit Function
 
 Success:
-        strFieldName = CStr(ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID))
+        strFieldName = ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID)
         If strFieldName = "" Then ' not defined, so use the PjField string
             strFieldName = CStr(mvarProjectProxy.GetFieldName(MSPFieldID))
         End If
@@ -346,7 +346,7 @@ cqDateError:
         End If
 
 ShouldBeOK:
-        strFieldName = CStr(ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID))
+        strFieldName = ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID)
         If strFieldName = "" Then ' not defined, so use the PjField string
             strFieldName = CStr(mvarProjectProxy.GetFieldName(MSPFieldID))
         End If
@@ -406,7 +406,7 @@ ShouldBeOK:
         Else
             Dim strFieldName As String
             Dim args As Object()
-            strFieldName = CStr(ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID))
+            strFieldName = ProjectProxy.Project.Application.CustomFieldGetName(MSPFieldID)
             If strFieldName = "" Then ' not defined, so use the PjField string
                 strFieldName = CStr(mvarProjectProxy.GetFieldName(MSPFieldID))
             End If

@@ -48,7 +48,7 @@ InitI18nErrorHandler:
 
         On Error Resume Next
         Dim rs As String
-        rs = CStr(ResString(strName))
+        rs = ResString(strName)
         ' An empty or missing resource returns Nothing and skips formatting.
         If (rs = "") Then Exit Function
         ' Count is the number of inserts passed. With no inserts the array is empty, UBound is -1,
@@ -80,19 +80,19 @@ InitI18nErrorHandler:
         Dim tmp As String
 
         src = 1
-        pos = InStr(CInt(src), fstr, "%", CompareMethod.Text)
+        pos = InStr(src, fstr, "%", CompareMethod.Text)
 
         Do Until pos = 0
 
-            tmp = tmp & Mid(fstr, CInt(src), CInt(pos - src))
+            tmp = tmp & Mid(fstr, src, pos - src)
             pos = pos + 1
 
-            Select Case Mid(fstr, CInt(pos), 1)
+            Select Case Mid(fstr, pos, 1)
 
                 Case "0" To "9" '0 thru 9
 
                     Dim j As Integer
-                    j = CInt(ConsumeInteger(fstr, pos))
+                    j = ConsumeInteger(fstr, pos)
                     ' Placeholders are 1-based. %0 or a number above count adds nothing. For
                     ' example, "Saved %1 of %2" with inserts {"3","5"} gives "Saved 3 of 5".
                     If 0 < j And j <= count Then
@@ -110,14 +110,14 @@ InitI18nErrorHandler:
                     ' Any other character after a percent is copied as itself, so %% gives a
                     ' single %.
                     src = pos + 1
-                    tmp = tmp & Mid(fstr, CInt(pos), 1)
+                    tmp = tmp & Mid(fstr, pos, 1)
 
             End Select
-            pos = InStr(CInt(src), fstr, "%", CompareMethod.Text)
+            pos = InStr(src, fstr, "%", CompareMethod.Text)
         Loop
 
         ' Appends the text after the last percent.
-        FormatString = tmp & Mid(fstr, CInt(src))
+        FormatString = tmp & Mid(fstr, src)
 
     End Function
 
@@ -131,14 +131,14 @@ InitI18nErrorHandler:
         Dim val As Integer
         Dim digchar As String
 
-        code = Asc(Mid(formatStr, CInt(pos), 1))
+        code = Asc(Mid(formatStr, pos, 1))
         val = 0
 
         Do
             ' Builds the value digit by digit. For example, "12" gives 1, then 12.
             val = val * 10 + (code - 48)
             pos = pos + 1
-            digchar = Mid(formatStr, CInt(pos), 1)
+            digchar = Mid(formatStr, pos, 1)
             ' Stops at the end of the string when the digits run to the end.
             If digchar = "" Then Exit Do
             code = Asc(digchar)
@@ -153,13 +153,13 @@ InitI18nErrorHandler:
 
         Dim temp As String
 
-        temp = Mid(formatStr, CInt(pos), 1)
+        temp = Mid(formatStr, pos, 1)
         ' A field enclosed in ! characters is skipped. If there is no closing !, the scan stops at
         ' the end of the string.
         If temp = "!" Then
             Do
                 pos = pos + 1
-                temp = Mid(formatStr, CInt(pos), 1)
+                temp = Mid(formatStr, pos, 1)
                 If temp = "" Then Exit Sub
             Loop Until temp = "!"
             pos = pos + 1

@@ -719,7 +719,7 @@ errclear:
         ' The key joins record type and field with a dot, the same form used by
         ' GetTaskFieldMapping and RemoveTaskFieldMapping. Hashtable.Add would throw on a repeated
         ' key; the checks above stop that from happening.
-        mvarTaskFieldMappings.Add(New String(CQRecordType & "." & fm.CQField), fm)
+        mvarTaskFieldMappings.Add(CQRecordType & "." & fm.CQField, fm)
 
         For i = 0 To mvarTaskFieldMappingSequence.Count - 1
             ' Each Project field enters the sequence once, even when it is mapped for several
@@ -1018,7 +1018,7 @@ errclear:
                 ' A revision number of 0 is taken as never saved, so SaveAs is called without a
                 ' name. Otherwise the explicit path is used.
                 rev = mvarProject.RevisionNumber
-                If rev = 0 Or rev = 0 Then ' project has no name or path
+                If rev = 0 Then ' project has no name or path
                     mvarProject.SaveAs()
                 Else
                     mvarProject.SaveAs(strFileName)
@@ -1927,10 +1927,8 @@ reset:
     ''' </summary>
     Public Function CloneTask(ByVal src As MSProject.Task, ByVal dest As MSProject.Task)
         'Quick and dirty task cloning.  This sets all of the fields on dest to be the same as on src
-        Dim x As Type
         Dim fields As System.Array
-        x = GetType(MSProject.PjField)
-        fields = System.Enum.GetValues(x)
+        fields = System.Enum.GetValues(GetType(MSProject.PjField))
         'It is not safe to clone every field on the task
         On Error Resume Next
         Dim i As MSProject.PjField

@@ -460,21 +460,19 @@ HandleErr:
             For index = 0 To .Count - 1
                 FieldProxy = mvarFieldProxies(.Item(index))
                 If Not FieldProxy Is Nothing Then
-                    If Not FieldProxy Is Nothing Then
-                        If SynchType = SYNCH_BIDIRECTIONAL Then
-                            If Not FieldProxy.Synchronize(frm) Then
-                                Synchronize = False
-                                Exit Function
-                            End If
-                        ElseIf SynchType = SYNCH_TO_CLEARQUEST Then
-                            FieldProxy.PushToCQ(frm)
-                        ElseIf SynchType = SYNCH_TO_MSPROJECT Then
-                            FieldProxy.PullFromCQ(frm)
-                        Else
-                            ' An unknown SynchType stops the loop and returns False.
+                    If SynchType = SYNCH_BIDIRECTIONAL Then
+                        If Not FieldProxy.Synchronize(frm) Then
                             Synchronize = False
                             Exit Function
                         End If
+                    ElseIf SynchType = SYNCH_TO_CLEARQUEST Then
+                        FieldProxy.PushToCQ(frm)
+                    ElseIf SynchType = SYNCH_TO_MSPROJECT Then
+                        FieldProxy.PullFromCQ(frm)
+                    Else
+                        ' An unknown SynchType stops the loop and returns False.
+                        Synchronize = False
+                        Exit Function
                     End If
                 End If
             Next index

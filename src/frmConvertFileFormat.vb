@@ -117,7 +117,7 @@ NextTest1:
 			'from a list of values.
 			On Error GoTo NextTest2
 			' A non-empty first entry in the value list means the field is restricted to a list.
-			str = mvarApp.CustomFieldValueListGetItem(id, MSProject.PjValueListItem.pjValueListItemValue, 0)
+			str = mvarApp.CustomFieldValueListGetItem(id, MSProject.PjValueListItem.pjValueListValue, 0)
 			If Not str = "" Then Exit Sub
 
 NextTest2:

@@ -89,14 +89,13 @@ Partial Public Class frmCreateMapping
 
     Private Sub btnOK_Click(ByVal sender As Object, _
             ByVal e As System.EventArgs) Handles btnOK.Click
-        Dim tmp As String
         Dim fieldname As String
         Dim fieldid As Integer
         If lbxCQFields.SelectedItem Is Nothing Or _
                 lbxMSPFields.SelectedItem Is Nothing Then
             Beep()
         Else
-            tmp = CStr(lbxCQFields.SelectedItem)
+            CQField = CStr(lbxCQFields.SelectedItem)
             fieldname = CStr(lbxMSPFields.SelectedItem)
             'Convert MSPField from String to Integer
             For Each fieldid In mvarValidMSPFields.Keys
@@ -104,7 +103,6 @@ Partial Public Class frmCreateMapping
                     Exit For
                 End If
             Next
-            CQField = tmp
             MSPField = fieldid
             ' 0 means prompt the user (rbtnAsk), 1 means ClearQuest wins and 2 means Project wins.
             Master = 0

@@ -15,8 +15,6 @@ Partial Public Class frmSelectResource
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        I18N.InternationalizeForm(Me)
-
         ' These fields must be set before PopulateTextFields, because the explanation label is
         ' formatted with CQUser.
         mvarProjectProxy = proxy

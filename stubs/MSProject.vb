@@ -288,10 +288,9 @@ Namespace MSProject
         pjCalcNone = 10
     End Enum
 
-    ''' <summary>The part of a value-list item CustomFieldValueListGetItem returns: its value (the code uses both names).</summary>
+    ''' <summary>The part of a value-list item CustomFieldValueListGetItem returns: its value.</summary>
     Public Enum PjValueListItem
         pjValueListValue = 0
-        pjValueListItemValue = 0
     End Enum
 
     ''' <summary>Facts about field ids, and the error numbers the stand-in raises.</summary>
@@ -377,18 +376,11 @@ Namespace MSProject
         End Function
     End Module
 
-    ''' <summary>The part of Application that the code reaches through CType(app, _MSProject).</summary>
-    Public Interface _MSProject
-        Sub CustomFieldRename(ByVal FieldID As Integer, Optional ByVal NewName As String = "")
-    End Interface
-
     ''' <summary>
     ''' The host: the command bars, the active project, and the custom task fields of the active
     ''' project (the methods take the field id as Integer, so PjField and PjCustomField both pass).
     ''' </summary>
     Public Class Application
-        Implements _MSProject
-
         Private mActiveProject As Project
         Private ReadOnly mCommandBars As New Office.CommandBars()
 
@@ -422,7 +414,7 @@ Namespace MSProject
         End Sub
 
         ''' <summary>Gives the field the display name NewName; without one the field is back to no name.</summary>
-        Public Sub CustomFieldRename(ByVal FieldID As Integer, Optional ByVal NewName As String = "") Implements _MSProject.CustomFieldRename
+        Public Sub CustomFieldRename(ByVal FieldID As Integer, Optional ByVal NewName As String = "")
             CustomField(FieldID).Name = If(NewName, "")
             mActiveProject.Changed()
         End Sub
