@@ -117,7 +117,7 @@ Namespace Office
         End Function
 
         ''' <summary>A control by position (from 1) or by caption; an error when there is none.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As String) As CommandBarControl
+        Default Public ReadOnly Property Item(ByVal Index As Object) As CommandBarControl
             Get
                 If TypeOf Index Is String Then
                     For Each ctrl As CommandBarControl In Items
